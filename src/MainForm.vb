@@ -383,7 +383,7 @@ Public Class MainForm
                     Return v
                 End Function
         ' An equality is clipped as "<=" and then ">=". This leaves a region of zero width along
-        ' the line, which DrawPlot draws as a segment when two points remain.
+        ' the line, which DrawPlot draws as a segment once its repeated points are merged.
         If c.Op = "=" Then
             Dim le As New ConstraintRow() With {.A = c.A, .B = c.B, .RHS = c.RHS, .Op = "<="}
             Dim ge As New ConstraintRow() With {.A = c.A, .B = c.B, .RHS = c.RHS, .Op = ">="}
@@ -452,12 +452,14 @@ Public Class MainForm
         End Using
 
         ' The region starts as the whole plotted square, which already applies x ≥ 0 and y ≥ 0.
-        ' Each constraint then cuts it down in turn.
+        ' Each constraint then cuts it down in turn. With no constraints nothing is filled.
         Dim poly As New List(Of PointF)() From {New PointF(0, 0), New PointF(CSng(plotLimit), 0), New PointF(CSng(plotLimit), CSng(plotLimit)), New PointF(0, CSng(plotLimit))}
         For Each c In currentConstraints
             poly = ClipPolygon(poly, c)
         Next
-        If poly.Count >= 3 Then
+        ' Clipping repeats the end points of an equality's segment, so a point is kept once.
+        poly = poly.Where(Function(p, i) Not poly.Take(i).Any(Function(q) Math.Abs(q.X - p.X) < 0.0001 AndAlso Math.Abs(q.Y - p.Y) < 0.0001)).ToList()
+        If poly.Count >= 3 AndAlso currentConstraints.Count > 0 Then
             Using fill As New SolidBrush(Color.FromArgb(95, 40, 165, 116))
                 g.FillPolygon(fill, poly.Select(Function(pt) toScreen(pt.X, pt.Y)).ToArray())
             End Using
