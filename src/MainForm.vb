@@ -474,7 +474,8 @@ Public Class MainForm
             Dim c = currentConstraints(idx)
             Dim pts As New List(Of PointF)()
             ' The line is intersected with the four edges of the square, and only hits inside the
-            ' square are kept. The first two hits are joined.
+            ' square are kept. A line through a corner hits two edges there, so that point is kept
+            ' once. The first two hits are joined.
             If Math.Abs(c.B) > EPS Then
                 Dim y0 As Double = c.RHS / c.B
                 Dim y1 As Double = (c.RHS - c.A * plotLimit) / c.B
@@ -487,6 +488,7 @@ Public Class MainForm
                 If x0 >= 0 AndAlso x0 <= plotLimit Then pts.Add(toScreen(x0, 0))
                 If x1 >= 0 AndAlso x1 <= plotLimit Then pts.Add(toScreen(x1, plotLimit))
             End If
+            pts = pts.Where(Function(p, i) Not pts.Take(i).Any(Function(q) Math.Abs(q.X - p.X) < 0.5 AndAlso Math.Abs(q.Y - p.Y) < 0.5)).ToList()
             If pts.Count >= 2 Then
                 Using p As New Pen(colors(idx Mod colors.Length), 2)
                     g.DrawLine(p, pts(0), pts(1))

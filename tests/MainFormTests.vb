@@ -37,14 +37,25 @@ Public Class MainFormTests
     ''' The background, grid, axes, lines and labels all have G below B or R.
     ''' </summary>
     Private Shared Function GreenPixels(form As MainForm) As Integer
+        Return Pixels(form, Function(c) c.G > c.B + 8 AndAlso c.G > c.R + 20)
+    End Function
+
+    ''' <summary>
+    ''' Counts the plot's pixels of the first constraint's steel blue line. No other part of the
+    ''' plot has B and G that far above R.
+    ''' </summary>
+    Private Shared Function FirstLinePixels(form As MainForm) As Integer
+        Return Pixels(form, Function(c) c.B > c.R + 60 AndAlso c.G > c.R + 30)
+    End Function
+
+    Private Shared Function Pixels(form As MainForm, match As Func(Of Color, Boolean)) As Integer
         Dim plot = Part(Of Panel)(form, "plot")
         Dim count = 0
         Using bmp As New Bitmap(plot.Width, plot.Height)
             plot.DrawToBitmap(bmp, New Rectangle(0, 0, plot.Width, plot.Height))
             For x = 0 To bmp.Width - 1
                 For y = 0 To bmp.Height - 1
-                    Dim c = bmp.GetPixel(x, y)
-                    If c.G > c.B + 8 AndAlso c.G > c.R + 20 Then count += 1
+                    If match(bmp.GetPixel(x, y)) Then count += 1
                 Next
             Next
         End Using
@@ -93,6 +104,9 @@ Public Class MainFormTests
                      Assert.Contains("SOLUZIONE OTTIMA: x = 6; y = 0", text)
                      Assert.Contains("VALORE OTTIMO: Z = 180", text)
                      Assert.True(GreenPixels(form) > 0)
+                     ' y ≥ 2x is steeper than 45 degrees and meets two edges at the origin.
+                     Solve(form, 30, 20, True, {-2, 1, ">=", 0}, {1, 1, "<=", 6})
+                     Assert.True(FirstLinePixels(form) > 100)
                  End Sub)
     End Sub
 
