@@ -33,21 +33,16 @@ Public Class MainFormTests
     End Function
 
     ''' <summary>
-    ''' Paints the plot panel to a bitmap and counts the pixels of the green region or segment.
-    ''' The background, grid, axes, lines and labels all have G below B or R.
+    ''' Counts the plot's pixels of the green region or segment. The background, grid, axes, lines
+    ''' and labels all have G below B or R.
     ''' </summary>
     Private Shared Function GreenPixels(form As MainForm) As Integer
         Return Pixels(form, Function(c) c.G > c.B + 8 AndAlso c.G > c.R + 20)
     End Function
 
     ''' <summary>
-    ''' Counts the plot's pixels of the first constraint's steel blue line. No other part of the
-    ''' plot has B and G that far above R.
+    ''' Paints the plot panel to a bitmap and counts the pixels that match.
     ''' </summary>
-    Private Shared Function FirstLinePixels(form As MainForm) As Integer
-        Return Pixels(form, Function(c) c.B > c.R + 60 AndAlso c.G > c.R + 30)
-    End Function
-
     Private Shared Function Pixels(form As MainForm, match As Func(Of Color, Boolean)) As Integer
         Dim plot = Part(Of Panel)(form, "plot")
         Dim count = 0
@@ -104,9 +99,10 @@ Public Class MainFormTests
                      Assert.Contains("SOLUZIONE OTTIMA: x = 6; y = 0", text)
                      Assert.Contains("VALORE OTTIMO: Z = 180", text)
                      Assert.True(GreenPixels(form) > 0)
-                     ' y ≥ 2x is steeper than 45 degrees and meets two edges at the origin.
+                     ' y ≥ 2x is steeper than 45 degrees and meets two edges at the origin. Its line is
+                     ' the first one, steel blue: no other part of the plot has B and G that far above R.
                      Solve(form, 30, 20, True, {-2, 1, ">=", 0}, {1, 1, "<=", 6})
-                     Assert.True(FirstLinePixels(form) > 100)
+                     Assert.True(Pixels(form, Function(c) c.B > c.R + 60 AndAlso c.G > c.R + 30) > 100)
                  End Sub)
     End Sub
 
