@@ -237,16 +237,16 @@ Public Class MainForm
         Dim res As New List(Of PointF)()
         For i As Integer = 0 To lines.Count - 2
             For j As Integer = i + 1 To lines.Count - 1
-                Dim p1 = lines(i)
-                Dim p2 = lines(j)
-                Dim det As Double = p1.A * p2.B - p2.A * p1.B
+                Dim line1 = lines(i)
+                Dim line2 = lines(j)
+                Dim det As Double = line1.A * line2.B - line2.A * line1.B
                 ' A near-zero determinant means the lines are parallel or identical, so they have
                 ' no single crossing point.
                 If Math.Abs(det) < EPS Then Continue For
                 ' Cramer's rule. For x + y = 6 and 2x + y = 8, det = 1·1 − 2·1 = −1, x = (6 −
                 ' 8)/−1 = 2 and y = (8 − 12)/−1 = 4.
-                Dim x As Double = (p1.RHS * p2.B - p2.RHS * p1.B) / det
-                Dim y As Double = (p1.A * p2.RHS - p2.A * p1.RHS) / det
+                Dim x As Double = (line1.RHS * line2.B - line2.RHS * line1.B) / det
+                Dim y As Double = (line1.A * line2.RHS - line2.A * line1.RHS) / det
                 ' Three or more lines through one point would add the same vertex again. The
                 ' 0.0001 tolerance makes it appear once.
                 If Feasible(x, y, cs) AndAlso Not res.Any(Function(p) Math.Abs(p.X - x) < 0.0001 AndAlso Math.Abs(p.Y - y) < 0.0001) Then
