@@ -436,12 +436,8 @@ Public Class MainForm
         Using grid As New Pen(Color.FromArgb(221, 229, 237), 1.0F), axis As New Pen(Color.FromArgb(35, 58, 79), 2.0F)
             For i As Integer = 0 To 10
                 Dim v As Double = plotLimit * i / 10
-                Dim p1 As PointF = toScreen(v, 0)
-                Dim p2 As PointF = toScreen(v, plotLimit)
-                g.DrawLine(grid, p1, p2)
-                p1 = toScreen(0, v)
-                p2 = toScreen(plotLimit, v)
-                g.DrawLine(grid, p1, p2)
+                g.DrawLine(grid, toScreen(v, 0), toScreen(v, plotLimit))
+                g.DrawLine(grid, toScreen(0, v), toScreen(plotLimit, v))
                 Using f As New Font("Segoe UI", 8.0F)
                     g.DrawString(v.ToString("0.##"), f, Brushes.DimGray, toScreen(v, 0).X - 10, frameBottom + 8)
                     g.DrawString(v.ToString("0.##"), f, Brushes.DimGray, frameOrigin - 50, toScreen(0, v).Y - 8)
