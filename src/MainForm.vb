@@ -320,7 +320,7 @@ Public Class MainForm
             optimum = Nothing
 
             Dim sb As New StringBuilder()
-            sb.AppendLine((If(maximize, "MASSIMIZZAZIONE", "MINIMIZZAZIONE")) & $"  Z = {objA:0.##}x + {objB:0.##}y")
+            sb.AppendLine(If(maximize, "MASSIMIZZAZIONE", "MINIMIZZAZIONE") & $"  Z = {objA:0.##}x + {objB:0.##}y")
             sb.AppendLine("Vincoli: x >= 0, y >= 0")
             For Each c In cs
                 sb.AppendLine($"  {c.A:0.##}x + {c.B:0.##}y {c.Op} {c.RHS:0.##}")
